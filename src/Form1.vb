@@ -454,10 +454,10 @@ Public Class Form1
                 lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i), 6))
             Next
             For i = 0 To 7
-                lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i), 6))
+                lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i + 8), 6))
             Next
             For i = 0 To 7
-                lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i), 6))
+                lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i + 16), 6))
             Next
         Catch ex As Exception
 
