@@ -1,23 +1,140 @@
+' Form1 as the program shows it, on a serial line made of a socat pty pair: the program's end is
+' linked under /dev/ttyUSB*, the far end is written by the test or by the logger stand-in.
 Public Class Form1Tests
-    Public Sub New()
-        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+    Implements IDisposable
+
+    Private Const Port As String = "/dev/ttyUSB90"
+    Private Const FarEnd As String = "/tmp/xbee-test-far"
+    Private ReadOnly form As Form1
+    Private ReadOnly started As New List(Of Process)
+
+    Shared Sub New()
+        DataReceivedPump.Start()
     End Sub
 
-    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
+    Public Sub New()
+        Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory
+        form = New Form1()
+        form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Dispose()
+        For Each process In started
+            Diagnostics.Process.Start("kill", CStr(process.Id)).WaitForExit()
+            process.WaitForExit()
+        Next
+    End Sub
+
+    Private Function Find(Of T As Control)(name As String) As T
         Return CType(form.Controls.Find(name, True)(0), T)
     End Function
 
+    ' Runs the form's message loop until the condition holds or the time is up.
+    Private Shared Function Until(condition As Func(Of Boolean), seconds As Double) As Boolean
+        Dim clock = Stopwatch.StartNew()
+        Do Until condition() OrElse clock.Elapsed.TotalSeconds > seconds
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return condition()
+    End Function
+
+    Private Function Start(file As String, arguments As String) As Process
+        Dim info As New ProcessStartInfo(file, arguments) With {.UseShellExecute = False, .RedirectStandardError = True}
+        Dim process = Diagnostics.Process.Start(info)
+        started.Add(process)
+        Return process
+    End Function
+
+    Private Function MakeSerialLine() As Process
+        Dim socat = Start("socat", $"pty,link={Port},raw,echo=0 pty,link={FarEnd},raw,echo=0")
+        Assert.True(Until(Function() File.Exists(Port) AndAlso File.Exists(FarEnd), 5))
+        Return socat
+    End Function
+
+    Private Sub Connect()
+        MakeSerialLine()
+        Dim ports = Find(Of ComboBox)("cbxPortNo")
+        Assert.True(Until(Function() ports.Items.Contains(Port), 2))
+        ports.SelectedItem = Port
+        Find(Of Button)("btnConnect").PerformClick()
+    End Sub
+
     <Fact>
     Public Sub StartFillsEachLoggersSettingsFromInitCfg()
-        Using form As New Form1()
-            form.Show()
-            Dim table = Find(Of ListView)(form, "lvwComm")
-            Assert.Equal(8, table.Items.Count)
-            For row = 0 To 7
-                For logger = 1 To 3
-                    Assert.Equal("0000" & logger & (row + 1), table.Items(row).SubItems(logger).Text)
-                Next
+        Dim table = Find(Of ListView)("lvwComm")
+        Assert.Equal(8, table.Items.Count)
+        For row = 0 To 7
+            For logger = 1 To 3
+                Assert.Equal("0000" & logger & (row + 1), table.Items(row).SubItems(logger).Text)
             Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PortListShowsANewPortAndIsRebuiltOnlyWhenThePortsChange()
+        Dim socat = MakeSerialLine()
+        Dim ports = Find(Of ComboBox)("cbxPortNo")
+        Assert.True(Until(Function() ports.Items.Contains(Port), 2))
+        Assert.Equal(0, ports.SelectedIndex)
+
+        ports.SelectedIndex = -1
+        Until(Function() False, 1)
+        Assert.Equal(-1, ports.SelectedIndex)
+
+        Diagnostics.Process.Start("kill", CStr(socat.Id)).WaitForExit()
+        Assert.True(Until(Function() Not ports.Items.Contains(Port), 2))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectOpensThePortAndAppendsWhatItReceives()
+        Connect()
+        Assert.True(Find(Of GroupBox)("cbxSetting").Enabled)
+        Assert.False(Find(Of Button)("btnConnect").Enabled)
+        Assert.False(Find(Of ComboBox)("cbxPortNo").Enabled)
+
+        Using writer As New StreamWriter(New FileStream(FarEnd, FileMode.Open, FileAccess.Write, FileShare.ReadWrite))
+            writer.Write("@1 from the far end" & vbCrLf)
         End Using
+        Dim received = Find(Of TextBox)("tbxDataReceived")
+        Assert.True(Until(Function() received.Text.Contains("@1 from the far end"), 2))
+    End Sub
+
+    <Fact>
+    Public Sub SearchFindsTheLoggersAndLogsEachOnesReadingsIntoItsColumns()
+        Connect()
+        Dim loggers = Start("mono", "Launcher.exe --loggers " & FarEnd)
+        Dim heard As New Concurrent.ConcurrentQueue(Of String)
+        AddHandler loggers.ErrorDataReceived, Sub(sender, e) If e.Data IsNot Nothing Then heard.Enqueue(e.Data)
+        loggers.BeginErrorReadLine()
+        Find(Of NumericUpDown)("nudSampTime").Value = 5
+        Find(Of Button)("btnSearch").PerformClick()
+
+        Assert.True(Until(Function() {"cbxNo1", "cbxNo2", "cbxNo3"}.All(Function(name) Find(Of CheckBox)(name).Checked), 4))
+        Dim data = Find(Of ListView)("lvwData")
+        Assert.True(Until(Function() data.Items.Count > 0 AndAlso
+                              Enumerable.Range(1, 12).All(Function(column) data.Items(0).SubItems(column).Text <> ""), 8))
+        For logger = 1 To 3
+            ' The stand-in's fourth field starts with its logger number.
+            Assert.StartsWith(CStr(logger), data.Items(0).SubItems(logger * 4).Text)
+        Next
+        Assert.Contains(heard, Function(line) Text.RegularExpressions.Regex.IsMatch(line, "^@[123][0-9A-F]{2}$"))
+    End Sub
+
+    <Fact>
+    Public Sub StopEndsLoggingAndEnablesSearchAndSave()
+        Connect()
+        Find(Of NumericUpDown)("nudSampTime").Value = 5
+        Find(Of Button)("btnSearch").PerformClick()
+        Dim data = Find(Of ListView)("lvwData")
+        Assert.True(Until(Function() data.Items.Count > 0, 5))
+
+        Find(Of Button)("btnStop").PerformClick()
+        Until(Function() False, 5.5)
+        Assert.Equal(1, data.Items.Count)
+        Assert.True(Find(Of Button)("btnSearch").Enabled)
+        Assert.True(Find(Of Button)("btnDataSave").Enabled)
+        Assert.False(Find(Of Button)("btnStop").Enabled)
     End Sub
 End Class
