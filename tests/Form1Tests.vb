@@ -50,14 +50,13 @@ Public Class Form1Tests
     Private Function MakeSerialLine() As Process
         Dim socat = Start("socat", $"pty,link={Port},raw,echo=0 pty,link={FarEnd},raw,echo=0")
         Assert.True(Until(Function() File.Exists(Port) AndAlso File.Exists(FarEnd), 5))
+        Assert.True(Until(Function() Find(Of ComboBox)("cbxPortNo").Items.Contains(Port), 2))
         Return socat
     End Function
 
     Private Sub Connect()
         MakeSerialLine()
-        Dim ports = Find(Of ComboBox)("cbxPortNo")
-        Assert.True(Until(Function() ports.Items.Contains(Port), 2))
-        ports.SelectedItem = Port
+        Find(Of ComboBox)("cbxPortNo").SelectedItem = Port
         Find(Of Button)("btnConnect").PerformClick()
     End Sub
 
@@ -76,7 +75,6 @@ Public Class Form1Tests
     Public Sub PortListShowsANewPortAndIsRebuiltOnlyWhenThePortsChange()
         Dim socat = MakeSerialLine()
         Dim ports = Find(Of ComboBox)("cbxPortNo")
-        Assert.True(Until(Function() ports.Items.Contains(Port), 2))
         Assert.Equal(0, ports.SelectedIndex)
 
         ports.SelectedIndex = -1
