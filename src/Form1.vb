@@ -87,8 +87,13 @@ Public Class Form1
 
 #Region "シリアル通信でのデータ取得確認"
         Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
-        SerialPort1.PortName = cbxPortNo.Items(cbxPortNo.SelectedIndex).ToString
-        SerialPort1.Open()
+        Try
+            SerialPort1.PortName = cbxPortNo.Items(cbxPortNo.SelectedIndex).ToString
+            SerialPort1.Open()
+        Catch ex As Exception
+            MsgBox(cbxPortNo.Text & "に接続できません", , "ERROR")
+            Exit Sub
+        End Try
 
         btnConnect.Enabled = False                                  ''接続中は他の操作を禁止する。
         cbxPortNo.Enabled = False
@@ -482,7 +487,7 @@ Public Class Form1
             listnum = lvwData.Items.Count - 1
             For i = 0 To listnum
                 str = ""
-                For j = 1 To 4
+                For j = 1 To 12
                     ' Each value is zero-padded or cut to six characters, quoted and followed by a
                     ' comma. For example, "12" becomes "000012",.
                     str = str + """" + Microsoft.VisualBasic.Right("000000" + lvwData.Items(i).SubItems(j).Text, 6) + ""","

@@ -54,6 +54,20 @@ Public Class Form1Tests
         Return socat
     End Function
 
+    ' Clicks the button while a timer hands the first window that the click opens to answer.
+    Private Sub ClickAndAnswer(button As String, answer As Action(Of Form))
+        Dim poll As New Timer With {.Interval = 200}
+        AddHandler poll.Tick, Sub()
+                                  Dim opened = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(window) window IsNot form)
+                                  If opened Is Nothing Then Return
+                                  poll.Stop()
+                                  answer(opened)
+                              End Sub
+        poll.Start()
+        Find(Of Button)(button).PerformClick()
+        poll.Dispose()
+    End Sub
+
     Private Sub Connect()
         MakeSerialLine()
         Find(Of ComboBox)("cbxPortNo").SelectedItem = Port
@@ -100,7 +114,21 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub SearchFindsTheLoggersAndLogsEachOnesReadingsIntoItsColumns()
+    Public Sub ConnectWithNoPortSelectedWarnsAndLeavesTheControlsAsTheyWere()
+        MakeSerialLine()
+        Find(Of ComboBox)("cbxPortNo").SelectedIndex = -1
+        Dim title = ""
+        ClickAndAnswer("btnConnect", Sub(box)
+                                         title = box.Text
+                                         box.Close()
+                                     End Sub)
+        Assert.Equal("ERROR", title)
+        Assert.True(Find(Of Button)("btnConnect").Enabled)
+        Assert.False(Find(Of GroupBox)("cbxSetting").Enabled)
+    End Sub
+
+    ' Connects, starts the logger stand-in and searches at a 5 s rate; returns what the loggers hear.
+    Private Function SearchWithLoggers() As Concurrent.ConcurrentQueue(Of String)
         Connect()
         Dim loggers = Start("mono", "Launcher.exe --loggers " & FarEnd)
         Dim heard As New Concurrent.ConcurrentQueue(Of String)
@@ -108,11 +136,20 @@ Public Class Form1Tests
         loggers.BeginErrorReadLine()
         Find(Of NumericUpDown)("nudSampTime").Value = 5
         Find(Of Button)("btnSearch").PerformClick()
+        Return heard
+    End Function
 
+    Private Function FirstRowFilled(data As ListView) As Boolean
+        Return Until(Function() data.Items.Count > 0 AndAlso
+                         Enumerable.Range(1, 12).All(Function(column) data.Items(0).SubItems(column).Text <> ""), 8)
+    End Function
+
+    <Fact>
+    Public Sub SearchFindsTheLoggersAndLogsEachOnesReadingsIntoItsColumns()
+        Dim heard = SearchWithLoggers()
         Assert.True(Until(Function() {"cbxNo1", "cbxNo2", "cbxNo3"}.All(Function(name) Find(Of CheckBox)(name).Checked), 4))
         Dim data = Find(Of ListView)("lvwData")
-        Assert.True(Until(Function() data.Items.Count > 0 AndAlso
-                              Enumerable.Range(1, 12).All(Function(column) data.Items(0).SubItems(column).Text <> ""), 8))
+        Assert.True(FirstRowFilled(data))
         For logger = 1 To 3
             ' The stand-in's fourth field starts with its logger number.
             Assert.StartsWith(CStr(logger), data.Items(0).SubItems(logger * 4).Text)
@@ -134,5 +171,23 @@ Public Class Form1Tests
         Assert.True(Find(Of Button)("btnSearch").Enabled)
         Assert.True(Find(Of Button)("btnDataSave").Enabled)
         Assert.False(Find(Of Button)("btnStop").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesEveryLoggersColumnsOfEachRow()
+        SearchWithLoggers()
+        Dim data = Find(Of ListView)("lvwData")
+        Assert.True(FirstRowFilled(data))
+        Find(Of Button)("btnStop").PerformClick()
+
+        Dim saved = Path.Combine(Path.GetTempPath(), "xbee-test-save.csv")
+        File.Delete(saved)
+        ClickAndAnswer("btnDataSave", Sub(dialog)
+                                          Dim name = dialog.Controls.OfType(Of ComboBox).First(Function(box) box.Text.StartsWith("WLG"))
+                                          name.Text = saved
+                                          dialog.AcceptButton.PerformClick()
+                                      End Sub)
+        Dim row = Enumerable.Range(1, 12).Select(Function(column) """" & data.Items(0).SubItems(column).Text & """,")
+        Assert.Equal(String.Concat(row), File.ReadAllLines(saved)(0))
     End Sub
 End Class
