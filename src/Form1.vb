@@ -434,13 +434,17 @@ Public Class Form1
 
         FileNum = FreeFile()
         ''ファイルをエリアに読み込む
-        FileOpen(FileNum, Fname, OpenMode.Input)
-        Do Until EOF(FileNum)
-            Log = LineInput(FileNum)
-            If Microsoft.VisualBasic.Left(Trim(Log), 1) <> ";" And Trim(Log) <> "" Then
-                tmpBox.AppendText(Log + vbCrLf)
-            End If
-        Loop
+        Try
+            FileOpen(FileNum, Fname, OpenMode.Input)
+            Do Until EOF(FileNum)
+                Log = LineInput(FileNum)
+                If Microsoft.VisualBasic.Left(Trim(Log), 1) <> ";" And Trim(Log) <> "" Then
+                    tmpBox.AppendText(Log + vbCrLf)
+                End If
+            Loop
+        Catch ex As Exception
+            MsgBox(ex.Message, , "ERROR")
+        End Try
         FileClose(FileNum)
         ''設定の行数チェック
         If tmpBox.Lines.Count <> 25 Then
@@ -465,6 +469,12 @@ Public Class Form1
                 lvwComm.Items(i).SubItems.Add(Microsoft.VisualBasic.Left(tmpBox.Lines(i + 16), 6))
             Next
         Catch ex As Exception
+            ' A short file leaves the settings it lacks blank.
+            For i = 0 To 7
+                Do While lvwComm.Items(i).SubItems.Count < 4
+                    lvwComm.Items(i).SubItems.Add("")
+                Loop
+            Next
 
         Finally
             tmpBox.Dispose()
