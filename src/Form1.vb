@@ -6,7 +6,7 @@ Public Class Form1
     ''  0: 自動データ取得をしない
     ''  1: 検索を開始する
     ''  2: データ転送を開始する   
-     Private tm3cond As Integer = 0
+    Private tm3cond As Integer = 0
     Private lvwdatanum As Integer = 0
     Private Const MAXTERM As Integer = 3
     Private FileName As String
@@ -86,7 +86,7 @@ Public Class Form1
 #End Region
 
 #Region "シリアル通信でのデータ取得確認"
-        Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
+    Private Sub btnConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConnect.Click
         Try
             SerialPort1.PortName = cbxPortNo.Items(cbxPortNo.SelectedIndex).ToString
             SerialPort1.Open()
