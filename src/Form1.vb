@@ -198,7 +198,6 @@ Public Class Form1
     ''
     Private Sub Timer3_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer3.Tick
         Static HisTK As Integer
-        Static RowCount As Integer = -1
         Static DlogNum As Integer
         ''データ用
         Dim stm As String                   ''入力データ
@@ -208,11 +207,10 @@ Public Class Form1
         Dim NowTK As Integer                ''いま時刻(ms単位)
         Dim HisReq As Integer               ''コマンド要求先端
         Static TickCnt As Integer           ''コマンド要求後の後端
-        Dim nouda As Integer
+        Dim Correction As Integer
 
         ''タイマーの制御（制御用）
-        Static XbeeData As Integer
-        Static XbeeFlag As Integer
+        Static ElapsedTK As Integer
 
         ' Masking clears the sign bit, so the tick count stays non-negative after it passes
         ' Integer.MaxValue.
@@ -290,14 +288,12 @@ Public Class Form1
         If timer_state = 3 Then
             ''制御用定数
             HisReq = nudSampTime.Value * 1000
-            XbeeData = NowTK
-
-            XbeeFlag = XbeeData - HisTK
+            ElapsedTK = NowTK - HisTK
 
             ' The first tick after start has TickCnt 0, so a row is added at once. At a 10 s rate
             ' the next rows follow at 10000 and 20000 ms elapsed. Rows follow elapsed time, not
             ' received replies.
-            If XbeeFlag >= (HisReq * TickCnt) Then
+            If ElapsedTK >= (HisReq * TickCnt) Then
                 ''ロギング周期
 
                 TickCnt = TickCnt + 1
@@ -327,23 +323,23 @@ Public Class Form1
                     Next
                     ''次のXBEE送信
                     ''AINの値を設計値に合わせていく。
-                    '' nouda*100msで速度設定値と一致させていく。
-                    nouda = (XbeeFlag Mod HisReq - ((DlogNum + 1) * 1000)) / 10
+                    '' Correction*100msで速度設定値と一致させていく。
+                    Correction = (ElapsedTK Mod HisReq - ((DlogNum + 1) * 1000)) / 10
 
-                    ' nouda is the reply's position inside the sample period, minus one second per
+                    ' Correction is the reply's position inside the sample period, minus one second per
                     ' logger number, in tens of milliseconds. Example: period 10000 ms, elapsed
                     ' 23500 ms, logger 2: (3500 - 2000) / 10 = 150. TextBox1 is hidden in the
                     ' designer, so this value is not shown.
-                    TextBox1.Text = nouda
+                    TextBox1.Text = Correction
 
-                    ' The clamp keeps nouda within a signed byte, so the two hex digits sent are
+                    ' The clamp keeps Correction within a signed byte, so the two hex digits sent are
                     ' its two's complement. -5 gives Hex "FFFFFFFB" and is sent as "FB"; 150 is
                     ' sent as "7F".
-                    If nouda >= 127 Then nouda = 127
-                    If nouda <= -128 Then nouda = -128
+                    If Correction >= 127 Then Correction = 127
+                    If Correction <= -128 Then Correction = -128
 
                     ''指令値を送信
-                    SerialPort1.Write("@" + CStr(DlogNum + 1) + Microsoft.VisualBasic.Right("00" + Hex(nouda), 2) + vbCrLf)
+                    SerialPort1.Write("@" + CStr(DlogNum + 1) + Microsoft.VisualBasic.Right("00" + Hex(Correction), 2) + vbCrLf)
                     '' フロー制御解除（待機）
                     Do Until (SerialPort1.BytesToWrite = 0)
 
